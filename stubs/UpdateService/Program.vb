@@ -1,0 +1,76 @@
+' Stand-in for the update web service that wsUS.UpdateService calls, which can't be reached
+' from here. It answers the proxy's SOAP 1.1 RPC/encoded calls over HTTP from a catalogue file
+' (updates.txt beside this file shows its lines).
+' Usage: mono UpdateServiceStub.exe [PORT [CATALOGUE]]
+
+Module Program
+    Const EnvelopeFormat As String = "<?xml version=""1.0"" encoding=""utf-8""?>" &
+        "<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/"" xmlns:soapenc=""http://schemas.xmlsoap.org/soap/encoding/"" " &
+        "xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:xsd=""http://www.w3.org/2001/XMLSchema"">" &
+        "<soap:Body{0}>{1}</soap:Body></soap:Envelope>"
+    Const EncodingStyle As String = " soap:encodingStyle=""http://schemas.xmlsoap.org/soap/encoding/"""
+
+    Private Password As String
+    Private ReadOnly Updates As New List(Of String())
+
+    Sub Main(args As String())
+        Dim port As String = If(args.Length > 0, args(0), "8080")
+        Dim catalogue As String = If(args.Length > 1, args(1), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "updates.txt"))
+        For Each line As String In File.ReadAllLines(catalogue)
+            If line.Trim() = "" OrElse line.StartsWith("#") Then Continue For
+            Dim fields As String() = line.Split("|"c)
+            Select Case fields(0)
+                Case "password" : Password = fields(1)
+                Case "update" : Updates.Add(fields)
+            End Select
+        Next
+
+        Dim listener As New HttpListener()
+        listener.Prefixes.Add("http://+:" & port & "/")
+        listener.Start()
+        Console.WriteLine("Update service stand-in listening on port " & port)
+        Do
+            Serve(listener.GetContext())
+        Loop
+    End Sub
+
+    Private Sub Serve(context As HttpListenerContext)
+        Dim status As Integer = 200
+        Dim reply As String
+        Try
+            Dim operation As XElement = XDocument.Load(context.Request.InputStream).Root.Elements().Last().Elements().First()
+            Dim method As String = operation.Name.LocalName
+            Dim arguments As Dictionary(Of String, String) = operation.Elements().ToDictionary(Function(e) e.Name.LocalName, Function(e) e.Value)
+            If arguments("p") <> Password Then Throw New UnauthorizedAccessException("Wrong password.")
+            Dim result As String
+            Select Case method
+                Case "GetUpdateByInstallerVer"
+                    Dim update As String() = FindUpdate(CInt(arguments("XMLProductCode")), Version.Parse(arguments("InstallerVersion")))
+                    result = If(update Is Nothing, "empty", String.Join("|", update, 1, 5))
+                Case Else
+                    Throw New NotSupportedException("Operation not served: " & method)
+            End Select
+            reply = String.Format(EnvelopeFormat, EncodingStyle, String.Format("<tns:{0}Response xmlns:tns=""{1}""><{0}Result xsi:type=""xsd:string"">{2}</{0}Result></tns:{0}Response>",
+                method, operation.Name.NamespaceName, SecurityElement.Escape(result)))
+        Catch ex As Exception
+            status = 500
+            reply = String.Format(EnvelopeFormat, "",
+                "<soap:Fault><faultcode>soap:Client</faultcode><faultstring>" & SecurityElement.Escape(ex.Message) & "</faultstring></soap:Fault>")
+        End Try
+        Dim bytes As Byte() = Text.Encoding.UTF8.GetBytes(reply)
+        context.Response.StatusCode = status
+        context.Response.ContentType = "text/xml; charset=utf-8"
+        context.Response.OutputStream.Write(bytes, 0, bytes.Length)
+        context.Response.Close()
+    End Sub
+
+    ' The catalogue's update line for that product with the highest version above the caller's, or Nothing.
+    Private Function FindUpdate(code As Integer, current As Version) As String()
+        Dim best As String() = Nothing
+        For Each update As String() In Updates
+            Dim offered As Version = Version.Parse(update(2))
+            If CInt(update(1)) = code AndAlso offered > current AndAlso (best Is Nothing OrElse offered > Version.Parse(best(2))) Then best = update
+        Next
+        Return best
+    End Function
+End Module
