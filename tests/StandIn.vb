@@ -17,7 +17,11 @@ Public Class StandIn
             "update|12|1.0.0|Base|First|http://localhost/12/1.0.0",
             "update|12|2.1.0|Newest|Third|http://localhost/12/2.1.0",
             "update|12|2.0.0|Middle|Second|http://localhost/12/2.0.0",
-            "update|7|9.0.0|Other|Other product|http://localhost/7/9.0.0"})
+            "update|7|9.0.0|Other|Other product|http://localhost/7/9.0.0",
+            "message|12|5|Five",
+            "message|12|1|One",
+            "message|12|3|Three",
+            "message|7|4|Other product"})
         Service = Mono("UpdateServiceStub.exe", Port & " """ & catalogue & """")
         For tries As Integer = 1 To 100
             Try

@@ -12,6 +12,7 @@ Module Program
 
     Private Password As String
     Private ReadOnly Updates As New List(Of String())
+    Private ReadOnly Messages As New List(Of String())
 
     Sub Main(args As String())
         Dim port As String = If(args.Length > 0, args(0), "8080")
@@ -22,6 +23,7 @@ Module Program
             Select Case fields(0)
                 Case "password" : Password = fields(1)
                 Case "update" : Updates.Add(fields)
+                Case "message" : Messages.Add(fields)
             End Select
         Next
 
@@ -42,16 +44,29 @@ Module Program
             Dim method As String = operation.Name.LocalName
             Dim arguments As Dictionary(Of String, String) = operation.Elements().ToDictionary(Function(e) e.Name.LocalName, Function(e) e.Value)
             If arguments("p") <> Password Then Throw New UnauthorizedAccessException("Wrong password.")
+            Dim resultType As String = "xsi:type=""xsd:string"""
             Dim result As String
             Select Case method
-                Case "GetUpdateByInstallerVer"
-                    Dim update As String() = FindUpdate(CInt(arguments("XMLProductCode")), Version.Parse(arguments("InstallerVersion")))
-                    result = If(update Is Nothing, "empty", String.Join("|", update, 1, 5))
+                Case "HelloWorld"
+                    result = "Hello World"
+                Case "GetUpdateByInstallerVer", "GetUpdateByMajMinRev", "GetUpdatesByMajMinRevSerial"
+                    Dim update As String() = FindUpdate(arguments)
+                    result = SecurityElement.Escape(If(update Is Nothing, "empty", String.Join("|", update, 1, 5)))
+                Case "GetUpdateByInstallerVerXML", "GetUpdateByMajMinRevXML", "GetUpdatesByMajMinRevSerialXML"
+                    Dim update As String() = FindUpdate(arguments)
+                    Dim updates As XElement = <updates/>
+                    If update IsNot Nothing Then updates.Add(<update code=<%= update(1) %> version=<%= update(2) %> name=<%= update(3) %> notes=<%= update(4) %> page=<%= update(5) %>/>)
+                    result = SecurityElement.Escape(updates.ToString(SaveOptions.DisableFormatting))
+                Case "GetMessages"
+                    Dim items As String() = Messages.Where(Function(m) CInt(m(1)) = CInt(arguments("XMLProductCode")) AndAlso CInt(m(2)) > CInt(arguments("LastMessageID"))).
+                        OrderBy(Function(m) CInt(m(2))).Select(Function(m) "<Item>" & SecurityElement.Escape(m(3)) & "</Item>").ToArray()
+                    resultType = String.Format("xsi:type=""soapenc:Array"" soapenc:arrayType=""xsd:string[{0}]""", items.Length)
+                    result = String.Concat(items)
                 Case Else
                     Throw New NotSupportedException("Operation not served: " & method)
             End Select
-            reply = String.Format(EnvelopeFormat, EncodingStyle, String.Format("<tns:{0}Response xmlns:tns=""{1}""><{0}Result xsi:type=""xsd:string"">{2}</{0}Result></tns:{0}Response>",
-                method, operation.Name.NamespaceName, SecurityElement.Escape(result)))
+            reply = String.Format(EnvelopeFormat, EncodingStyle, String.Format("<tns:{0}Response xmlns:tns=""{1}""><{0}Result {2}>{3}</{0}Result></tns:{0}Response>",
+                method, operation.Name.NamespaceName, resultType, result))
         Catch ex As Exception
             status = 500
             reply = String.Format(EnvelopeFormat, "",
@@ -64,8 +79,12 @@ Module Program
         context.Response.Close()
     End Sub
 
-    ' The catalogue's update line for that product with the highest version above the caller's, or Nothing.
-    Private Function FindUpdate(code As Integer, current As Version) As String()
+    ' The catalogue's update line for the caller's product with the highest version above the caller's,
+    ' or Nothing. The version comes as InstallerVersion or as iMajor, iMinor and iRevision.
+    Private Function FindUpdate(arguments As Dictionary(Of String, String)) As String()
+        Dim code As Integer = CInt(arguments("XMLProductCode"))
+        Dim current As Version = If(arguments.ContainsKey("InstallerVersion"), Version.Parse(arguments("InstallerVersion")),
+            New Version(CInt(arguments("iMajor")), CInt(arguments("iMinor")), CInt(arguments("iRevision"))))
         Dim best As String() = Nothing
         For Each update As String() In Updates
             Dim offered As Version = Version.Parse(update(2))
