@@ -9,7 +9,7 @@ Public Class ServiceCallTests
     Private ReadOnly Service As New wsUS.UpdateService()
 
     Public Sub New(standIn As StandIn)
-        Service.Url = "http://127.0.0.1:" & standIn.Port & "/"
+        Service.Proxy = New WebProxy("127.0.0.1", standIn.Port)
     End Sub
 
     <Fact>

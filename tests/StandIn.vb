@@ -1,4 +1,7 @@
 ' Runs the update service stand-in (stubs/UpdateService) on a free port with the tests' own catalogue.
+' One at a time, as the first to start makes the certificate that the others use.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class StandIn
     Implements IDisposable
 

@@ -24,7 +24,7 @@ Namespace wsUS
             MyBase.New
             ' Url is set per instance, so changing it after construction redirects every later
             ' call made through that instance.
-            Me.Url = "http://webservices.galdabex.com/20/UpdateService/UpdateService.asmx"
+            Me.Url = "https://webservices.galdabex.com/20/UpdateService/UpdateService.asmx"
         End Sub
         
         '''<remarks/>

@@ -1,6 +1,7 @@
 ' Stand-in for the update web service that wsUS.UpdateService calls, which can't be reached
-' from here. It answers the proxy's SOAP 1.1 RPC/encoded calls over HTTP from a catalogue file
-' (updates.txt beside this file shows its lines).
+' from here. It answers the proxy's SOAP 1.1 RPC/encoded calls over HTTPS from a catalogue file
+' (updates.txt beside this file shows its lines). PORT takes a web proxy's CONNECT requests and
+' ends the caller's TLS with a certificate for the service's host, made and trusted on first start.
 ' Usage: mono UpdateServiceStub.exe [PORT [CATALOGUE]]
 
 Module Program
@@ -9,6 +10,7 @@ Module Program
         "xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:xsd=""http://www.w3.org/2001/XMLSchema"">" &
         "<soap:Body{0}>{1}</soap:Body></soap:Envelope>"
     Const EncodingStyle As String = " soap:encodingStyle=""http://schemas.xmlsoap.org/soap/encoding/"""
+    Const ServiceHost As String = "webservices.galdabex.com"
 
     Private Password As String
     Private ReadOnly Updates As New List(Of String())
@@ -27,14 +29,78 @@ Module Program
             End Select
         Next
 
+        Dim serviceCertificate As X509Certificate2 = Certificate()
+        Dim probe As New TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim servicePort As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
         Dim listener As New HttpListener()
-        listener.Prefixes.Add("http://+:" & port & "/")
+        listener.Prefixes.Add("http://+:" & servicePort & "/")
         listener.Start()
+        Dim proxy As New TcpListener(IPAddress.Loopback, CInt(port))
+        proxy.Start()
         Console.WriteLine("Update service stand-in listening on port " & port)
+        Task.Run(Sub()
+                     Do
+                         Dim client As TcpClient = proxy.AcceptTcpClient()
+                         Task.Run(Sub() Tunnel(client, servicePort, serviceCertificate))
+                     Loop
+                 End Sub)
         Do
             Serve(listener.GetContext())
         Loop
     End Sub
+
+    ' A CONNECT to the service's host: the caller's TLS ends here and its requests go on, decrypted,
+    ' to the HttpListener. Other requests are not served.
+    Private Sub Tunnel(client As TcpClient, servicePort As Integer, serviceCertificate As X509Certificate2)
+        Using client
+            Dim stream As NetworkStream = client.GetStream()
+            Dim head As New StreamReader(stream, Text.Encoding.ASCII)
+            Dim requestLine As String = head.ReadLine()
+            Do Until head.ReadLine() = ""
+            Loop
+            If Not requestLine Like "CONNECT *" Then Return
+            Dim established As Byte() = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 Connection established" & vbCrLf & vbCrLf)
+            stream.Write(established, 0, established.Length)
+            Using tls As New SslStream(stream), service As New TcpClient("127.0.0.1", servicePort)
+                tls.AuthenticateAsServer(serviceCertificate)
+                Task.WaitAny(tls.CopyToAsync(service.GetStream()), service.GetStream().CopyToAsync(tls))
+            End Using
+        End Using
+    End Sub
+
+    ' The certificate for the service's host, made with openssl beside the stand-in on its first start
+    ' and added to the trusted roots of this user's Mono (~/.config/.mono/new-certs/Trust).
+    Private Function Certificate() As X509Certificate2
+        Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim pfx As String = Path.Combine(folder, ServiceHost & ".pfx")
+        If Not File.Exists(pfx) Then
+            OpenSsl("req -x509 -newkey rsa:2048 -nodes -days 3650 -subj /CN=" & ServiceHost & " -addext subjectAltName=DNS:" & ServiceHost &
+                " -addext basicConstraints=critical,CA:FALSE -keyout key.pem -out certificate.pem", folder)
+            Dim trust As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "new-certs", "Trust")
+            Dim hash As String = OpenSsl("x509 -hash -noout -in certificate.pem", folder).Trim()
+            Dim index As Integer = 0
+            Do While File.Exists(Path.Combine(trust, hash & "." & index))
+                index += 1
+            Loop
+            Directory.CreateDirectory(trust)
+            File.Copy(Path.Combine(folder, "certificate.pem"), Path.Combine(trust, hash & "." & index))
+            ' Mono reads a PKCS#12 file only in the older 3DES form, not in OpenSSL 3's default.
+            OpenSsl("pkcs12 -export -in certificate.pem -inkey key.pem -passout pass: -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1 -out " & ServiceHost & ".pfx", folder)
+        End If
+        Return New X509Certificate2(pfx, "")
+    End Function
+
+    Private Function OpenSsl(arguments As String, folder As String) As String
+        Dim start As New ProcessStartInfo("openssl", arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = folder}
+        Using running As Process = Process.Start(start)
+            Dim output As String = running.StandardOutput.ReadToEnd()
+            running.WaitForExit()
+            If running.ExitCode <> 0 Then Throw New InvalidOperationException("openssl " & arguments.Split(" "c)(0) & " failed.")
+            Return output
+        End Using
+    End Function
 
     Private Sub Serve(context As HttpListenerContext)
         Dim status As Integer = 200
