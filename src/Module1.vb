@@ -50,7 +50,7 @@ Sub Main()
                     MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
 
                     If DR = DialogResult.Yes Then
-                        sUrl = strResponseAry(4).ToString
+                        sUrl = strResponseAry(4)
                         If Not sUrl = String.Empty Then
                             If Not sUrl Is Nothing Then
                                 Dim uriResult As Uri = Nothing
