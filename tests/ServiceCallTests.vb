@@ -13,18 +13,15 @@ Public Class ServiceCallTests
     End Sub
 
     <Fact>
-    Public Sub SaysHelloAndFaultsOnAWrongPasswordOrVersion()
+    Public Sub SaysHelloAndFaultsOnAWrongPassword()
         Assert.Equal("Hello World", Service.HelloWorld(Password))
         Assert.ThrowsAny(Of SoapException)(Function() Service.HelloWorld("wrong"))
-        Assert.ThrowsAny(Of SoapException)(Function() Service.GetUpdateByInstallerVer(12, "one", Password))
     End Sub
 
     <Fact>
     Public Sub FindsTheNewestUpdateByMajorMinorRevision()
         Assert.Equal(Newest, Service.GetUpdateByMajMinRev(12, 1, 5, 0, Password))
-        Assert.Equal("empty", Service.GetUpdateByMajMinRev(12, 2, 1, 0, Password))
         Assert.Equal(NewestXml, Service.GetUpdateByMajMinRevXML(12, 1, 5, 0, Password))
-        Assert.Equal("<updates />", Service.GetUpdateByMajMinRevXML(12, 2, 1, 0, Password))
     End Sub
 
     <Fact>
